@@ -109,6 +109,14 @@ Module Module1
     Public SynonymText As String
 
     ''' <summary>
+    ''' The folder that holds the program's files, with no trailing separator. It is read from the
+    ''' assembly's original location, which stays right where a test runner shadow-copies it.
+    ''' </summary>
+    Public Function App_Path() As String
+        Return IO.Path.GetDirectoryName(New Uri(Reflection.Assembly.GetExecutingAssembly().CodeBase).LocalPath)
+    End Function
+
+    ''' <summary>
     ''' Lays out exam text: a question or option line begins with two spaces, one blank line
     ''' separates questions, and options stay directly under their question. Many steps depend on
     ''' the ones before them.
@@ -116,7 +124,7 @@ Module Module1
     Public Function STautoTEST(ByVal txt As String) As String
         Dim i, I1, j, range1 As Integer
         Dim ST, ST1, ST2 As String
-        txt = Module2.STauto(txt, 3) '修標點符號段落空格
+        txt = PDF2WIN1(txt) '修標點符號段落空格
         txt = txt.Replace(vbCr, "")
         txt = txt.Replace(Chr(12), "")       '換頁符號換行
         ' P_other holds one entry per line: a single character, then its replacement, ending with

@@ -30,4 +30,14 @@ Partial Module Module2
         End If
     End Function
 
+    ''' <summary>
+    ''' Returns TXT repeated N times; zero or a negative N gives an empty string.
+    ''' </summary>
+    Function CopyString(ByVal TXT As String, ByVal N As Integer) As String
+        CopyString = ""
+        For i = 1 To N
+            CopyString = CopyString + TXT
+        Next
+    End Function
+
 End Module
