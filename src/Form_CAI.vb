@@ -139,10 +139,11 @@ Public Class Form_CAI
         On Error GoTo L0
         st = InputBox("共有 " & PL & " 題", "請輸入開始題號", "1")
         ns = CInt(st)
-        If ns >= PL Then
+        If ns > PL Then
             MsgBox("太多題了，從重新輸入，或預設成第1題")
             Ps = 1
             RichTextBox1.Text = RichTextBox3.Lines(0)
+            RichTextBox2.Text = RichTextBox3.Lines(1)
         Else
             Ps = ns
             RichTextBox1.Text = RichTextBox3.Lines(2 * ns - 2)
