@@ -296,7 +296,7 @@ Module Module1
         txt = txt.Replace("(G)" + vbLf + "  (", "(G) (")
         txt = txt.Replace("(H)" + vbLf + "  (", "(H) (")
         txt = txt.Replace("(I)" + vbLf + "  (", "(I) (")
-        txt = txt.Replace("(AJ)" + vbLf + "  (", "(AJ) (")
+        txt = txt.Replace("(J)" + vbLf + "  (", "(J) (")
         ' Adds a space after every label. The next line removes the doubled space this creates
         ' where a space was already present.
         txt = txt.Replace("(A)", "(A) ")
@@ -1329,7 +1329,7 @@ L0:
         ST = ST.Replace(ChrW(&H2817), "r")
         ST = ST.Replace(ChrW(&H2818), "~")
         ST = ST.Replace(ChrW(&H2819), "d")
-        ST = ST.Replace(ChrW(&H281A), "J")
+        ST = ST.Replace(ChrW(&H281A), "j")
         ST = ST.Replace(ChrW(&H281B), "g")
         ST = ST.Replace(ChrW(&H281C), ">")
         ST = ST.Replace(ChrW(&H281D), "n")
@@ -1401,14 +1401,14 @@ L0:
         ST = ST.Replace("r", ChrW(&H2817))
         ST = ST.Replace("~", ChrW(&H2818))
         ST = ST.Replace("d", ChrW(&H2819))
-        ST = ST.Replace("J", ChrW(&H281A))
+        ST = ST.Replace("j", ChrW(&H281A))
         ST = ST.Replace("g", ChrW(&H281B))
         ST = ST.Replace(">", ChrW(&H281C))
         ST = ST.Replace("n", ChrW(&H281D))
         ST = ST.Replace("t", ChrW(&H281E))
         ST = ST.Replace("q", ChrW(&H281F))
-        ST = ST.Replace(", ", ChrW(&H2820))
-        ST = ST.Replace(" * ", ChrW(&H2821))
+        ST = ST.Replace(",", ChrW(&H2820))
+        ST = ST.Replace("*", ChrW(&H2821))
         ST = ST.Replace("5", ChrW(&H2822))
         ST = ST.Replace("<", ChrW(&H2823))
         ST = ST.Replace("-", ChrW(&H2824))
@@ -1835,8 +1835,8 @@ L0:
                 ST1 = ST1.Replace("  ", " ")
                 ST1 = ST1.Replace("  ", " ")
                 ST1 = ST1.Replace("  ", " ")
-                ST1 = ST1.Replace(".,{ ", ".,{")
-                ST1 = ST1.Replace(" .,{", ".,{")
+                ST1 = ST1.Replace(".,( ", ".,(")
+                ST1 = ST1.Replace(" .,(", ".,(")
                 txt = txt.Replace(ST2, ST1)
             End If
         End While
@@ -2156,8 +2156,6 @@ L0:
         '°日本角度  °UK角度 °a後面加上a是第一象限角b是第二象限角
         '後面加上c是第三象限角d是第四象限角
         txt = P_Latex2brl1(txt)
-        txt = txt.Replace("\{", "{")
-        txt = txt.Replace("\}", "}")
         txt = txt.Replace("\%", "%")
         txt = txt.Replace("\left", "")
         txt = txt.Replace("\right", "")

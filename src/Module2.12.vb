@@ -281,7 +281,7 @@ Partial Module Module2
                 Case "Ⅰ" : s = s + ",i"
                 Case "Ⅱ" : s = s + ",,ii"
                 Case "Ⅲ" : s = s + ",,iii"
-                Case "Ⅳ" : s = s + ",iv"
+                Case "Ⅳ" : s = s + ",,iv"
                 Case "Ⅴ" : s = s + ",v"
                 Case "Ⅵ" : s = s + ",,vi"
                 Case "Ⅶ" : s = s + ",,vii"

@@ -322,7 +322,7 @@ Partial Module Module2
 
                     End If
                 Case "l"
-                    If Mid(TXT, i + 1, 1) = " " Or Mid(TXT, i + 1, 1) = "-" Then
+                    If i = Len(TXT) Or Mid(TXT, i + 1, 1) = " " Or Mid(TXT, i + 1, 1) = "-" Then
                         If PH Then
                             s1 = s1 & "驚嘆號 "
                         Else

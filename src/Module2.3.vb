@@ -69,12 +69,12 @@ Partial Module Module2
                 Case "^" '輸入顏色符
                     T1 = T1 & "$"
                 Case "A", "B", "C", "D", "E", "F", "G", "H", "I", "J", "K", "L", "M" _
-               , "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Z"
+               , "N", "O", "P", "Q", "R", "S", "T", "U", "V", "W", "X", "Y", "Z"
                     T1 = T1 + "," & A1
                 Case "@"
                     T1 = T1 & "~2"
-                    If x < Len(ST) Then
-                        If InStr(" =<>", Mid(ST, x + 1, 1)) > 0 Then 'ST Number
+                    If x < Len(XST) - 1 Then
+                        If InStr(" =<>", Mid(XST, x + 1, 1)) > 0 Then 'ST Number
                             T1 = T1 + ChrW(&HFF02)
                         Else
                             T1 = T1 + ChrW(&HFF02) & """"

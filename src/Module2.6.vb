@@ -86,7 +86,7 @@ Partial Module Module2
                     Select Case before_char
                         Case "-" : Sresult = Sresult + "「" : i = i + 1
                         Case ";" : Sresult = Sresult + "私名" : i = i + 1
-                        Case Else : Sresult = Sresult & "﹑"
+                        Case Else : Sresult = Sresult & "；"
                     End Select
 
                 ' If "{" is followed by a tone key, the tone is left for the next pass. On the

@@ -271,8 +271,7 @@ Partial Module Module2
                     ' The text after the first occurrence of t in P_MathS is added before the
                     ' Select below. It runs up to the next carriage return, with at most 20
                     ' characters. A character found there can therefore get both outputs. v keeps
-                    ' the last character read, and it is checked later for ":" and for the dash
-                    ' signs.
+                    ' the last character read, and it is checked later for ":".
                     If t > "~" Then
                         Dim il, ie As Integer
                         il = InStr(P_MathS, t)
@@ -381,7 +380,6 @@ Partial Module Module2
                                 End If
                                 If 後 <> " " Or i = j Then Math2brl = Math2brl & " " '1102032255
                             Case "→"
-                                If 前 <> " " Or i = 2 Then Math2brl = Math2brl & " "
                                 s = Mid(st, i + 1, 1)
                                 If 前 <> " " Or i = 2 Then Math2brl = Math2brl & " "
                                 If s = "←" Then
@@ -408,7 +406,7 @@ Partial Module Module2
                             Case "§" : Math2brl = Math2brl & " `,s "  '1104081749
                             Case "＋", "﹢" : Math2brl = Math2brl & "+" '0102220907
                             Case "－", "─", "﹣"
-                                If v = "－" Or v = "－" Or v = "─" Then Math2brl = Math2brl & Chr(34) & "1" : i = i + 1 Else Math2brl = Math2brl & "-"
+                                If 後 = "－" Or 後 = "－" Or 後 = "─" Then Math2brl = Math2brl & Chr(34) & "1" : i = i + 1 Else Math2brl = Math2brl & "-"
                             Case "±" : Math2brl = Math2brl & "+-"
                             Case "×", "╳" : Math2brl = Math2brl & "`*"
                             Case "÷" : Math2brl = Math2brl & "./"
