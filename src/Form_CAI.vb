@@ -73,12 +73,12 @@ Public Class Form_CAI
     End Sub
 
     Private Sub Thebox_KeyUp(sender As Object, e As KeyEventArgs) Handles Thebox.KeyUp
-        If e.KeyCode = Keys.F Then kuf = 1
-        If e.KeyCode = Keys.D Then kud = 2
-        If e.KeyCode = Keys.S Then kus = 4
-        If e.KeyCode = Keys.J Then kuj = 8
-        If e.KeyCode = Keys.K Then kuk = 16
-        If e.KeyCode = Keys.L Then kul = 32
+        If e.KeyCode = Keys.F Then kuf = kdf
+        If e.KeyCode = Keys.D Then kud = kdd
+        If e.KeyCode = Keys.S Then kus = kds
+        If e.KeyCode = Keys.J Then kuj = kdj
+        If e.KeyCode = Keys.K Then kuk = kdk
+        If e.KeyCode = Keys.L Then kul = kdl
 
         ' A chord is done only when every key pressed has also been released, so kn equals ku.
         ' Until then, more keys can still join the cell.
@@ -103,9 +103,10 @@ Public Class Form_CAI
             ggs = ggs.Replace(vbCr, "")
             ggs = ggs.Replace(vbLf, "")
             Thebox.Text = ggs
-            If ggs = RichTextBox2.Text Then
+            If ggs = RichTextBox2.Text And PL > 0 Then
                 Thebox.Text = ""
                 Ps = Ps + 1
+                If Ps > PL Then Ps = 1
                 RichTextBox1.Text = RichTextBox3.Lines(2 * Ps - 2)
                 RichTextBox2.Text = RichTextBox3.Lines(2 * Ps - 1)
             End If

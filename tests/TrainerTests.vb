@@ -86,12 +86,17 @@ Public Class TrainerTests
         Assert.Equal("o", Cai.Thebox.Text)
 
         Down(Keys.F, Keys.S, Keys.Escape)
-        Up(Keys.F, Keys.S)
+        Up(Keys.F, Keys.S, Keys.Escape)
         Assert.Equal("o", Cai.Thebox.Text)
+        Down(Keys.D) : Up(Keys.D)
+        Assert.Equal("o1", Cai.Thebox.Text)
     End Sub
 
     <Fact>
     Public Sub Enter_MovesOnOnlyWhenTheCellsMatchTheAnswer()
+        Down(Keys.Enter) : Up(Keys.Enter)
+        Assert.Equal({"", "", ""}, {Cai.Thebox.Text, Cai.RichTextBox1.Text, Cai.RichTextBox2.Text})
+
         Cai.聲符ToolStripMenuItem.PerformClick()
         Down(Keys.F) : Up(Keys.F)
         Down(Keys.Enter) : Up(Keys.Enter)
@@ -106,15 +111,18 @@ Public Class TrainerTests
     End Sub
 
     <Fact>
-    Public Sub StartQuestion_ShowsTheNumberAsked_UpToTheLast()
+    Public Sub StartQuestion_ShowsTheNumberAsked_UpToTheLast_ThenStartsAgain()
         Cai.聲符ToolStripMenuItem.PerformClick()
         Assert.Empty(Answer(Cai.開始題數ToolStripMenuItem, "5"))
         AssertShows("ㄉ", "d")
+        Assert.Empty(Answer(Cai.開始題數ToolStripMenuItem, "abc"))
+        AssertShows("ㄉ", "d")
+        Assert.Equal({"太多題了，從重新輸入，或預設成第1題"}, Answer(Cai.開始題數ToolStripMenuItem, "22"))
+        AssertShows("ㄅ", "o")
         Assert.Empty(Answer(Cai.開始題數ToolStripMenuItem, "21"))
         AssertShows("ㄙ", "e")
-        Assert.Empty(Answer(Cai.開始題數ToolStripMenuItem, "abc"))
-        AssertShows("ㄙ", "e")
-        Assert.Equal({"太多題了，從重新輸入，或預設成第1題"}, Answer(Cai.開始題數ToolStripMenuItem, "22"))
+        Down(Keys.F, Keys.K) : Up(Keys.F, Keys.K)
+        Down(Keys.Enter) : Up(Keys.Enter)
         AssertShows("ㄅ", "o")
     End Sub
 End Class
