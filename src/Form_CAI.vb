@@ -152,6 +152,7 @@ Public Class Form_CAI
         End If
 
 L0:
+        Thebox.Focus()
     End Sub
 
     Private Sub Label3_Click(sender As Object, e As EventArgs) Handles Label3.Click

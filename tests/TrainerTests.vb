@@ -121,6 +121,7 @@ Public Class TrainerTests
         AssertShows("ㄅ", "o")
         Assert.Empty(Answer(Cai.開始題數ToolStripMenuItem, "21"))
         AssertShows("ㄙ", "e")
+        Assert.True(Cai.Thebox.Focused)
         Down(Keys.F, Keys.K) : Up(Keys.F, Keys.K)
         Down(Keys.Enter) : Up(Keys.Enter)
         AssertShows("ㄅ", "o")
