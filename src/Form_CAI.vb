@@ -103,12 +103,14 @@ Public Class Form_CAI
             ggs = ggs.Replace(vbCr, "")
             ggs = ggs.Replace(vbLf, "")
             Thebox.Text = ggs
+            Thebox.SelectionStart = Len(ggs)
             If ggs = RichTextBox2.Text And PL > 0 Then
                 Thebox.Text = ""
                 Ps = Ps + 1
                 If Ps > PL Then Ps = 1
                 RichTextBox1.Text = RichTextBox3.Lines(2 * Ps - 2)
                 RichTextBox2.Text = RichTextBox3.Lines(2 * Ps - 1)
+                Label1.Text = "共 " & CStr(PL) & " 題 / 第 " & CStr(Ps) & " 題"
             End If
         End If
     End Sub
@@ -125,7 +127,7 @@ Public Class Form_CAI
         kq = RichTextBox3.Lines.Length
         ' PL counts full question and answer pairs. For example, 7 lines give PL = 3.
         PL = kq \ 2
-        Label1.Text = "共 " & CStr((kq + 1) \ 2) & " 題 / 第 1 題"
+        Label1.Text = "共 " & CStr(PL) & " 題 / 第 1 題"
         Ps = 1
         RichTextBox1.Text = RichTextBox3.Lines(0)
         RichTextBox2.Text = RichTextBox3.Lines(1)
@@ -150,6 +152,7 @@ Public Class Form_CAI
             RichTextBox1.Text = RichTextBox3.Lines(2 * ns - 2)
             RichTextBox2.Text = RichTextBox3.Lines(2 * ns - 1)
         End If
+        Label1.Text = "共 " & CStr(PL) & " 題 / 第 " & CStr(Ps) & " 題"
 
 L0:
         Thebox.Focus()
