@@ -1758,6 +1758,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\left[\begin{array}{cc}")
             i2 = InStr(i1 + 2, txt, "\end{array}\right]")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ' 18 is the length of "\end{array}\right]", so the cut runs from the opener
                 ' through the end of the closer.
@@ -1790,6 +1791,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\left|\begin{array}{ll}")
             i2 = InStr(i1 + 2, txt, "\end{array}\right|")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ' "\end{array}\right|" is also 18 characters long.
                 ST2 = Mid(txt, i1, i2 + 18 - i1)
@@ -1819,6 +1821,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\left\{\begin{array}{c}")
             i2 = InStr(i1 + 2, txt, "\end{array}\right.")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ' "\end{array}\right." is 18 characters long as well.
                 ST2 = Mid(txt, i1, i2 + 18 - i1)
@@ -1846,6 +1849,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\begin{array}")
             i2 = InStr(i1 + 2, txt, "\end{array}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST2 = Mid(txt, i1, i2 + 12 - i1)
                 ST1 = ST2.Replace(" \\ ", vbLf)
@@ -1876,6 +1880,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\begin{cases}")
             i2 = InStr(i1 + 2, txt, "\end{cases}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST2 = Mid(txt, i1, i2 + 12 - i1)
                 ' Each cases row after the first starts a new line with ".,(".
@@ -1897,6 +1902,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\text {")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ' Drops the 7-character "\text {" and the closing brace, so "\text {I}" becomes
@@ -1912,6 +1918,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\overline{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ' "\overline{" is 10 characters long. "\overline{MH}" becomes "MH<:}, which
@@ -1926,6 +1933,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\overleftrightarrow{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ' "\overleftrightarrow{" is 20 characters long.
@@ -1939,6 +1947,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\overrightarrow{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ' "\overrightarrow{" is 16 characters long.
@@ -1952,6 +1961,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\vec{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ' "\vec{" is 5 characters long.
@@ -1967,6 +1977,7 @@ L0:
             ' "\overset{\frown}{" is 17 characters long. The search starts past the "}" that
             ' closes {\frown}, so it finds the argument's own brace.
             i2 = InStr(i1 + 18, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ST2 = Mid(ST1, 18, ST1.Length - 18)
@@ -1979,6 +1990,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\triangle{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ST2 = Mid(ST1, 11, ST1.Length - 11)
@@ -1992,6 +2004,7 @@ L0:
         While i1 > 0
             i1 = InStr(txt, "\angle{")
             i2 = InStr(i1 + 1, txt, "}")
+            If i2 = 0 Then Exit While
             If i1 > 0 And i2 - i1 > 0 Then
                 ST1 = Mid(txt, i1, i2 - i1 + 1)
                 ST2 = Mid(ST1, 8, ST1.Length - 8)
@@ -2005,11 +2018,14 @@ L0:
         ' This must run after the array and \overset conversions, because their openers also
         ' contain "}{". The forward scan counts braces to find the denominator's closing brace
         ' within 100 characters; the backward scan looks up to 50 characters for "\frac{".
-        ' Example: \frac{1}{2} becomes ?1/2#.
+        ' Example: \frac{1}{2} becomes ?1/2#. A "}{" that neither scan matches, such as the one in
+        ' \cfrac{1}{2}, ends the conversion.
         While i1 > 0
             i1 = InStr(txt, "}{")
             If i1 > 0 Then
                 i3 = 0
+                m1 = 0
+                i2 = 0
                 For i = i1 + 2 To i1 + 100
                     ST1 = Mid(txt, i, 1)
                     If ST1 = "{" Then i3 = i3 - 1
@@ -2019,13 +2035,14 @@ L0:
                         Exit For
                     End If
                 Next
-                For i = i1 To i1 - 50 Step -1
+                For i = i1 To Math.Max(1, i1 - 50) Step -1
                     ST1 = Mid(txt, i, 6)
                     If ST1 = "\frac{" Then
                         i2 = i
                         Exit For
                     End If
                 Next
+                If i2 = 0 Or m1 = 0 Then Exit While
                 ST1 = Mid(txt, i2, m1 - i2 + 1)
                 ST2 = Mid(ST1, 1, ST1.Length - 1) + "#"
                 ST2 = ST2.Replace("\frac{", "?")
@@ -2265,6 +2282,7 @@ L0:
             i3 = InStr(txt, "^{{")
             If i3 > 0 Then
                 i4 = InStr(i3 + 3, txt, "}}")
+                If i4 = 0 Then Exit While
                 ST5 = Mid(txt, i3, i4 - i3 + 2)
                 ST4 = ST5.Replace("^{{", "^{")
                 ST4 = ST4.Replace("}}", "}")
@@ -2277,6 +2295,7 @@ L0:
             i3 = InStr(txt, "_{{")
             If i3 > 0 Then
                 i4 = InStr(i3 + 3, txt, "}}")
+                If i4 = 0 Then Exit While
                 ST5 = Mid(txt, i3, i4 - i3 + 2)
                 ST4 = ST5.Replace("_{{", "_{")
                 ST4 = ST4.Replace("}}", "}")
@@ -2289,6 +2308,7 @@ L0:
             i3 = InStr(txt, "\sqrt{{")
             If i3 > 0 Then
                 i4 = InStr(i3 + 3, txt, "}}")
+                If i4 = 0 Then Exit While
                 ST5 = Mid(txt, i3, i4 - i3 + 2)
                 ST4 = ST5.Replace("\sqrt{{", "\sqrt{")
                 ST4 = ST4.Replace("}}", "}")

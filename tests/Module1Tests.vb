@@ -48,6 +48,14 @@ Public Class Module1Tests
     End Sub
 
     <Fact>
+    Public Sub Latex_UnclosedOpenersAndOtherFractionsAreLeftAsTheyAre()
+        P_latexBrl = ""
+        Assert.Equal("`(\begin{array}{cc} #1\\ #2", P_Latex2brl("\left[\begin{array}{cc} 1 \\ 2"))
+        Assert.Equal("\overline{AB", P_Latex2brl("\overline{AB"))
+        Assert.Equal("\cfrac{1}{2}", P_Latex2brl("\cfrac{1}{2}"))
+    End Sub
+
+    <Fact>
     Public Sub Latex_BracesAndBraceBlocksKeepTheirCells()
         P_latexBrl = ""
         Assert.Equal(".(1,2.)", P_Latex2brl("\left\{1,2\right\}"))
