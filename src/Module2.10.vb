@@ -131,6 +131,8 @@ Partial Module Module2
             If Mid(STT, i, 3) = "..." Then
                 EnglishToBraille = EnglishToBraille & "'''"
                 CC1 = Mid(STT, i + 3, 1)
+                If i + 3 = Len(STT) Then CC1 = ""
+                If CC1 >= "A" And CC1 <= "Z" Then EnglishToBraille = EnglishToBraille & "," : CC1 = LCase$(CC1)
                 i = i + 3
             End If
             If Mid(STT, i, 3) = "___" Then
@@ -142,7 +144,7 @@ Partial Module Module2
                 Case ","                ','                   
                     ' CC2 holds the previous character in lowercase and is "" at the start. A
                     ' comma directly after a digit stays ",", otherwise it becomes "1".
-                    If InStr("0123456789", CC2) > 0 Then
+                    If CC2 <> "" And InStr("0123456789", CC2) > 0 Then
                         EnglishToBraille = EnglishToBraille & ","
                     Else
                         EnglishToBraille = EnglishToBraille & "1"

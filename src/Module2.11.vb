@@ -68,6 +68,8 @@ Partial Module Module2
             If Mid(STT, X, 3) = "..." Then
                 Eng2Brl_old = Eng2Brl_old & "'''"
                 C1 = Mid(STT, X + 3, 1)
+                If X + 3 = Len(STT) Then C1 = ""
+                If C1 >= "A" And C1 <= "Z" Then Eng2Brl_old = Eng2Brl_old & "," : C1 = LCase(C1)
                 X = X + 3
             End If
             If Mid(STT, X, 3) = "___" Then

@@ -42,16 +42,17 @@ Partial Module Module2
         txt = txt.Replace(vbLf, "\")
         txt = txt.Replace("\\", vbLf & vbLf)
 
-        Const TMP1 As String = "D:\TEMP.txt"
-        ' File number 1 is used for both the write and the read-back. Writing and re-reading the
+        Dim TMP1 As String = IO.Path.Combine(IO.Path.GetTempPath(), "TEMP.txt")
+        Dim fn As Integer = FreeFile()
+        ' File number fn is used for both the write and the read-back. Writing and re-reading the
         ' text lets LineInput split it into one question per line.
-        FileOpen(1, TMP1, OpenMode.Output)
-        Print(1, txt)
-        FileClose(1)
-        FileOpen(1, TMP1, OpenMode.Input)
+        FileOpen(fn, TMP1, OpenMode.Output)
+        Print(fn, txt)
+        FileClose(fn)
+        FileOpen(fn, TMP1, OpenMode.Input)
 
-        While Not EOF(1)
-            Dim s1 As String = LineInput(1)
+        While Not EOF(fn)
+            Dim s1 As String = LineInput(fn)
             If s1.Length > 5 Then
                 Dim s2 As String = Mid(s1, 1, 1)
                 ' The label must be one of "ABCDEF全" at the start of the line, and its space must
@@ -59,13 +60,13 @@ Partial Module Module2
                 ' line feed, then "  解答：B ".
                 i = InStr("ABCDEF全", s2)
                 j = InStr(s1, " ")
-                If i > 0 And j < 6 Then
+                If i > 0 And j > 0 And j < 6 Then
                     s1 = Mid(s1, j + 1, s1.Length - j) & vbLf & "  解答：" & Mid(s1, 1, j)
                 End If
             End If
             s = s & s1 & vbLf
         End While
-        FileClose(1)
+        FileClose(fn)
 
 
         ' Restores the line breaks that were folded into "\" above.
@@ -111,14 +112,15 @@ Partial Module Module2
         txt = txt.Replace(vbLf & vbLf & vbLf, vbLf & vbLf)
 
 
-        Const TMP1 As String = "D:\TEMP.txt"
-        FileOpen(1, TMP1, OpenMode.Output)
-        Print(1, txt)
-        FileClose(1)
-        FileOpen(1, TMP1, OpenMode.Input)
+        Dim TMP1 As String = IO.Path.Combine(IO.Path.GetTempPath(), "TEMP.txt")
+        Dim fn As Integer = FreeFile()
+        FileOpen(fn, TMP1, OpenMode.Output)
+        Print(fn, txt)
+        FileClose(fn)
+        FileOpen(fn, TMP1, OpenMode.Input)
 
-        While Not EOF(1)
-            Dim s1 As String = LineInput(1)
+        While Not EOF(fn)
+            Dim s1 As String = LineInput(fn)
             If s1.Length > 5 Then
                 ' The search for a space starts at position 3, so it skips a space inside a label
                 ' like "(C)". Example: "(C) 12. Text" gives i = 4 and v = "1", so the line becomes
@@ -131,7 +133,7 @@ Partial Module Module2
             End If
             s = s & s1 & vbLf
         End While
-        FileClose(1)
+        FileClose(fn)
 
         s = STautoTEST(s)
 
@@ -172,14 +174,15 @@ Partial Module Module2
         txt = txt.Replace(vbLf & vbLf & vbLf, vbLf & vbLf)
 
 
-        Const TMP1 As String = "D:\temp.txt"
-        FileOpen(1, TMP1, OpenMode.Output)
-        Print(1, txt)
-        FileClose(1)
-        FileOpen(1, TMP1, OpenMode.Input)
+        Dim TMP1 As String = IO.Path.Combine(IO.Path.GetTempPath(), "TEMP.txt")
+        Dim fn As Integer = FreeFile()
+        FileOpen(fn, TMP1, OpenMode.Output)
+        Print(fn, txt)
+        FileClose(fn)
+        FileOpen(fn, TMP1, OpenMode.Input)
 
-        While Not EOF(1)
-            Dim s1 As String = LineInput(1)
+        While Not EOF(fn)
+            Dim s1 As String = LineInput(fn)
             If s1.Length > 5 Then
                 i = InStr(3, s1, " ")
                 TT = Mid(s1, i + 1, 1)
@@ -189,7 +192,7 @@ Partial Module Module2
             End If
             s = s & s1 & vbLf
         End While
-        FileClose(1)
+        FileClose(fn)
 
         s = STautoTEST(s)
 
@@ -378,7 +381,7 @@ Partial Module Module2
                 Case "{"
                     ' "{" followed by one of these characters is not treated as punctuation here.
                     ' It is left to the syllable checks below.
-                    If InStr("'1@`""", Mid(TXT, i + 1, 1)) = 0 Then
+                    If InStr("'1@`""a", Mid(TXT, i + 1, 1)) = 0 Then
                         If Mid(TXT, i + 1, 1) = "o" Then
                             If PH Then
                                 s1 = s1 & "精讀號 "

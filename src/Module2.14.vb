@@ -16,6 +16,7 @@ TTT:
         k = InStr(st, "`??") 'CHT '`??OR`[[]]
         If k > 0 Then
             l = InStr(k, st, "##") '另一邊 找`?WWW ## 皆為格式標示
+            If l = 0 Then GoTo err0
             s = Mid(st, k, l - k + 2)
             s = s.Replace("`??", "帶")
             s = s.Replace("##", "素")
@@ -26,6 +27,7 @@ TTT:
         k = InStr(st, "??") 'CHT '`??OR`[[]]
         If k > 0 Then
             l = InStr(k, st, "##") '另一邊 找`[[]]
+            If l = 0 Then GoTo err0
             s = Mid(st, k, l - k + 2)
             s = s.Replace("??", "子")
             s = s.Replace("##", "母")
@@ -86,7 +88,7 @@ TTT:
         Math2Ss = st
         Exit Function
 err0:
-        ' Any runtime error returns "xxx" instead of raising.
+        ' Any runtime error, or a "??" with no closing "##", returns "xxx" instead of raising.
         Math2Ss = "xxx"
     End Function
     Public Function HL_case(ByVal ST As String) As String

@@ -32,7 +32,7 @@ Partial Module Module2
                     ' last word.
                     i = InStr(n + 1, txt, " ")
                     If i < 1 Then i = Len(txt)
-                    tmp = Mid(txt, n + 1, (i - n) + 1)
+                    tmp = Mid(txt, n + 1, i - n)
                     Capson = True
                     If tmp > " " Then
                         For k = 1 To Len(tmp)

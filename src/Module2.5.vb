@@ -35,12 +35,12 @@ Partial Module Module2
                     BR += "n"
                 Case "ㄌ"
                     BR += "c"
-                ' ㄍ, ㄎ and ㄐ all give "k", and ㄒ and ㄙ both give "e", so the output cannot be
+                ' ㄍ and ㄐ both give "k", and ㄒ and ㄙ both give "e", so the output cannot be
                 ' mapped back one to one.
                 Case "ㄍ"
                     BR += "k"
                 Case "ㄎ"
-                    BR += "k"
+                    BR += "l"
                 Case "ㄏ"
                     BR += "r"
                 Case "ㄐ"

@@ -36,8 +36,8 @@ Partial Module Module2
             End If
 
 
-            ' Only the two characters before the "_" are checked. flag_surd is set even if neither
-            ' is alphanumeric.
+            ' Only the two characters before the "_" are checked, and the opener goes before the
+            ' first alphanumeric one. flag_surd is set even if neither is alphanumeric.
             If U > 0 And A >= U - 2 And A < U And flag_surd = False Then
                 If InStr(a_z, PreCH) > 0 Then
 
@@ -45,7 +45,7 @@ Partial Module Module2
                         RT = RT & "?"
                     End If
                 End If
-                flag_surd = True
+                If InStr(a_z, PreCH) > 0 Or A = U - 1 Then flag_surd = True
             End If
 
 
@@ -233,6 +233,7 @@ Partial Module Module2
 
                     If PreCH = "母" And N = K Then
                         RT = RT & "_"
+                        K = 0
                     End If
                     RT = RT & Q
 

@@ -103,12 +103,10 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub AnswerLabels_MoveBehindTheirQuestions()
-        ' The routines write their work file D:\TEMP.txt; under MONO_IOMAP that is D:/TEMP.txt in
-        ' the working folder.
-        IO.Directory.CreateDirectory("D:")
         P_other = ""
         Assert.Equal("1. Which?" & vbLf & "(A)x (B)y" & vbLf & "  解答：B " & vbLf & vbLf & "1. no label" & vbLf,
                      Test2AnsB("B 1. Which?" & vbLf & "(A)x (B)y" & vbLf & vbLf & "1. no label"))
+        Assert.Equal("Abcdefg" & vbLf, Test2AnsB("Abcdefg"))
         Dim labelled = "(C) 12. Which one?" & vbLf & vbLf & "(A) 13. Other one?"
         Dim expected = "12. Which one?" & vbLf & "  解答：" & vbLf & "  (C)" & vbLf & vbLf & "  13. Other one?" & vbLf & "  解答：" & vbLf & "  (A)" & vbLf & "  "
         Assert.Equal(expected, Test2AnsC(labelled))

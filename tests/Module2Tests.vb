@@ -9,6 +9,7 @@ Public Class Module2Tests
         Assert.Equal(")1a:""", ConvertBopomofoToBraille("ㄧㄚˊㄓˋ"))
         Assert.Equal(") 1a""", ConvertPhoneticToBraille2("ㄧㄚˊㄓˋ"))
         Assert.Equal("1a:""", ConvertPhoneticToBraille3("ㄧㄚˊㄓˋ"))
+        Assert.Equal("l`", ConvertPhoneticToBraille3("ㄎㄚˇ"))
     End Sub
 
     <Fact>
@@ -35,6 +36,8 @@ Public Class Module2Tests
         Assert.Equal(" ", BrailleToPhonetic("zz"))
         Assert.Equal("ㄅㄚˇ ㄇㄚ ！", Brl2SpeechMan("o>` m>' l", False))
         Assert.Equal("ㄇㄚ控驚嘆號 ", Brl2SpeechMan("m>' l", True))
+        BraillePages(4) = "{a ㄧㄠ˙" : P_bpMax = 4
+        Assert.Equal("ㄧㄠ˙", Brl2SpeechMan("{a", False))
     End Sub
 
     <Fact>
@@ -49,6 +52,7 @@ Public Class Module2Tests
     <Fact>
     Public Sub Brl2Key_GivesTheEditorsKeys()
         Assert.Equal("183{ESC} a87{ESC}{ESC}", Brl2Key("o>` m>a"))
+        Assert.Equal("{CAPSLOCK}ab{CAPSLOCK} {CAPSLOCK}3{CAPSLOCK}{ESC}", Brl2Key("ab #c"))
     End Sub
 
     <Fact>
@@ -93,6 +97,7 @@ Public Class Module2Tests
         Assert.Equal("#1 .k #2", Key2Math1("1=2"))
         Assert.Equal("#ab #c", ConvertNumeralsToBraille("12 3"))
         Assert.Equal("#ab", ConvertFullWidthNumerals("１２"))
+        Assert.Equal("xxx", Math2Ss("??1"))
     End Sub
 
     <Fact>
@@ -124,6 +129,7 @@ Public Class Module2Tests
         P_MathS = "子?" & vbCr & "母#" & vbCr & "根>" & vbCr & "束}" & vbCr
         Assert.Equal(",??1/2#,/3,#", Math2Brl_x0425("子子1/2母/3母"))
         Assert.Equal(">.>2.}x}", Math2Brl_x0425("根根2束x束"))
-        Assert.Equal("#1_?1/2_#", Math2Brl_x0425("1子1/2母"))
+        Assert.Equal("#1_?1/2_#+?3/4#", Math2Brl_x0425("1子1/2母+子3/4母"))
+        Assert.Equal(" .k ?x/1#", Math2Brl_x0425("=x_1"))
     End Sub
 End Class
