@@ -35,8 +35,8 @@ Partial Module Module2
                     BR += "n"
                 Case "ㄌ"
                     BR += "c"
-                ' ㄍ and ㄐ both give "k", and ㄒ and ㄙ both give "e", so the output cannot be
-                ' mapped back one to one.
+                ' ㄍ and ㄐ both give "k", ㄑ and ㄘ both give "j", and ㄒ and ㄙ both give "e", so the
+                ' output cannot be mapped back one to one.
                 Case "ㄍ"
                     BR += "k"
                 Case "ㄎ"
@@ -65,10 +65,10 @@ Partial Module Module2
                     BR += "g"
                     If InStr("　ˊˇˋ˙", Next_Pho) > 0 Then BR += ":"
                 Case "ㄗ"
-                    BR += "8"
+                    BR += "h"
                     If InStr("　ˊˇˋ˙", Next_Pho) > 0 Then BR += ":"
                 Case "ㄘ"
-                    BR += "0"
+                    BR += "j"
                     If InStr("　ˊˇˋ˙", Next_Pho) > 0 Then BR += ":"
                 Case "ㄙ"
                     BR += "e"

@@ -9,7 +9,7 @@ Public Class Module2Tests
         Assert.Equal(")1a:""", ConvertBopomofoToBraille("ㄧㄚˊㄓˋ"))
         Assert.Equal(") 1a""", ConvertPhoneticToBraille2("ㄧㄚˊㄓˋ"))
         Assert.Equal("1a:""", ConvertPhoneticToBraille3("ㄧㄚˊㄓˋ"))
-        Assert.Equal("l`", ConvertPhoneticToBraille3("ㄎㄚˇ"))
+        Assert.Equal("l`h:""j:1", ConvertPhoneticToBraille3("ㄎㄚˇㄗˋㄘˊ"))
     End Sub
 
     <Fact>
