@@ -86,10 +86,8 @@ Public Class Form_CAI
         ku = kuf + kud + kus + kuj + kuk + kul
 
         If kn = ku And ku > 0 Then
-            Dim ttt As String
             ' The chord's dot mask picks a 1-based character from BRL. For example, F and J
             ' together give 1 + 8 = 9, the ninth character.
-            ttt = Mid(BRL, ku, 1)
             Thebox.SelectedText = Mid(BRL, ku, 1)
             kdf = 0 : kdd = 0 : kds = 0 : kdj = 0 : kdk = 0 : kdl = 0
             kuf = 0 : kud = 0 : kus = 0 : kuj = 0 : kuk = 0 : kul = 0
@@ -121,9 +119,8 @@ Public Class Form_CAI
     End Sub
 
     Private Sub 聲符ToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles 聲符ToolStripMenuItem.Click
-        Dim kq, Pq As Integer
+        Dim kq As Integer
         RichTextBox3.LoadFile(App_Path() & "\cai\c01聲符.rtf", RichTextBoxStreamType.RichText)
-        Pq = 0
         kq = RichTextBox3.Lines.Length
         ' PL counts full question and answer pairs. For example, 7 lines give PL = 3.
         PL = kq \ 2

@@ -1,5 +1,3 @@
-Imports System.Speech
-Imports System.Speech.Synthesis
 Module Module1
     ''' <summary>
     ''' A negative result means the key is down, and the low bit gives the toggle state, as for Caps
@@ -413,9 +411,8 @@ Module Module1
     ''' text is returned, still carrying the added leading space and two trailing spaces.
     ''' </summary>
     Public Function brl2latexIQ(ByVal txt As String) As String
-        Dim tt, a, b, c, d, f As String
-        Dim i, len1, i1, i2, i3, i4, i5, i6, i7, i8, i9 As Integer
-        i1 = 0
+        Dim tt, d As String
+        Dim i, len1 As Integer
         tt = "  01234567890abcdedfghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWX.()#+- "
         txt = " " + txt + "  "
         txt = txt.Replace(" ~ ", " ～ ")
@@ -512,8 +509,8 @@ Module Module1
     ''' stages below matters.
     ''' </summary>
     Public Function brl2latex(ByVal txt As String) As String
-        Dim tt, a, b, c, d As String
-        Dim i, len1, i1, i2, i3, i4, i5, i6, i7, i8, i9 As Integer
+        Dim a, b, c, d As String
+        Dim i, len1, i1, i2, i3, i4, i5, i6, i8, i9 As Integer
         i1 = 0
         txt = " " + txt + "  "
         ' A lone tilde is moved to the full-width form so the "~" to "^" step below leaves it
@@ -1719,16 +1716,13 @@ L0:
     ''' opener is no longer found.
     ''' </summary>
     Public Function P_Latex2brl(ByVal txt As String) As String
-        Dim i, i1, i2, i3, i4, i5, locat1, locat2, m1 As Integer
+        Dim i, i1, i2, i3, m1 As Integer
         Dim ST1, ST2, ST3 As String
         P_Latex2brl = ""
         i1 = 0
         i2 = 0
         i3 = 0
         m1 = 0
-        i4 = 0
-        locat1 = 0
-        locat2 = 0
         txt = txt.Replace("  ", " ")
         txt = txt.Replace("  ", " ")
         txt = txt.Replace("\(", "")
@@ -2260,11 +2254,9 @@ L0:
     ''' </summary>
     Public Function P_Latex2brl2(ByVal txt As String) As String
         Dim i As Integer
-        Dim ST1, ST2, ST3, ST4, ST5 As String
-        Dim i1, i2, i3, i4 As Integer
+        Dim ST1, ST4, ST5 As String
+        Dim i3, i4 As Integer
         ST1 = ""
-        i2 = 0
-        i1 = 0
         ST5 = ""
         ST4 = ""
         i3 = 0
@@ -2333,9 +2325,8 @@ L0:
     ''' leading space and two trailing spaces.
     ''' </summary>
     Public Function math2latexIQ(ByVal txt As String) As String
-        Dim tt, a, b, c, d, f As String
-        Dim i, len1, i1, i2, i3, i4, i5, i6, i7, i8, i9 As Integer
-        i1 = 0
+        Dim tt, f As String
+        Dim i, len1 As Integer
         tt = "  01234567890abcdedfghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWX.()#+- "
         txt = " " + txt + "  "
         f = txt

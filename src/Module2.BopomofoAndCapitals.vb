@@ -1,5 +1,3 @@
-Imports System.Math
-Imports vb = Microsoft.VisualBasic
 Partial Module Module2
     ''' <summary>
     ''' Maps each symbol by its position in Ph1 to the same position in ZhuYin. Any runtime error
@@ -7,7 +5,7 @@ Partial Module Module2
     ''' </summary>
     Function ConvertBopomofoToBraille(ByVal PH As String) As String
         On Error GoTo FINISH4
-        Dim I As Integer, J As Integer, K As Integer
+        Dim I As Integer, J As Integer
 
         Dim ZhuYin, Ph1, Ph2, Ph3, NN, Brl As String
         ZhuYin = "opmqdfncklrkjeabighje*/|><!5w0%(vuxz:"
@@ -33,7 +31,6 @@ Partial Module Module2
                 XX = Mid(PH, I + 1, 1)
             End If
             J = InStr(Ph1, X)
-            K = InStr(Ph1, XX)
 
             If J > 0 And J < 22 Then
                 Brl = Brl & Mid(ZhuYin, J, 1)

@@ -8,16 +8,13 @@ Partial Module Module2
     Function Brl2Key(ByVal txt As String)
         On Error GoTo t1
         Dim i, j, k, n As Integer
-        Dim tmp, Tmp2, t3, t4, t123 As String
-        Dim in2str, chk, n012 As Short
+        Dim tmp, tmp2, t3, t4 As String
+        Dim in2str As Short
         Dim Capson, Quo1, Quo2 As Boolean
         in2str = 0
-        n012 = 0
-        chk = 0
         t4 = ""
         t3 = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
         tmp2 = " 2346780-,"
-        t123 = "01234567890"
         ' The leading space sends the first word through the " " case, so it gets the same
         ' all-capital check as later words. The Trim on return drops it again.
         txt = " " & Trim(LCase(txt))
@@ -99,11 +96,10 @@ Partial Module Module2
                     ' A number right after "(" or "{" also types an opening parenthesis before its
                     ' digits.
                     If n > 1 Then If Mid(txt, n - 1, 1) = "(" Or Mid(txt, n - 1, 1) = "{" Then t4 &= "{(}"
-                    chk = 1
                     For i = n + 1 To Len(txt)
                         Select Case Mid(txt, i, 1)
                             Case " "
-                                chk = 0 : t4 &= " {CAPSLOCK}" : Exit For
+                                t4 &= " {CAPSLOCK}" : Exit For
                             Case "a"
                                 t4 &= "1"
                             Case "b"

@@ -4,9 +4,8 @@ Partial Module Module2
         ' error.
         On Error GoTo L189
         Dim Sresult As String
-        Dim lenTxt As Integer, i As Integer, j As Integer, k As Integer, only_one As Integer = 0, count As Integer
-        Dim tempChar As String, before_char As String, After_char As String, dotChar As String
-        k = 0 : j = 0
+        Dim i As Integer, only_one As Integer = 0, count As Integer
+        Dim tempChar As String, before_char As String, After_char As String
         Sresult = ""
         ' The bound is read once; branches that look ahead add to i so the characters they consume
         ' are not converted again. Empty input returns "".
@@ -16,12 +15,12 @@ Partial Module Module2
                 Case " " : Sresult = Sresult + "　" ' 空格鍵
                 ' "#" starts number mode: the characters after it are read as digits and math
                 ' signs until a space or the end of the text.
-                Case "#" : Sresult = Sresult & "數" : j = 1
+                Case "#" : Sresult = Sresult & "數"
                     'count :如果數字已到達最末項應停止迴圈，否則會產生亂碼     2009/6/2
                     For count = i + 1 To Len(txt)
                         After_char = Mid(txt, count, 1)
                         Select Case After_char
-                            Case " " : j = 0 : Sresult = Sresult & "  " : Exit For
+                            Case " " : Sresult = Sresult & "  " : Exit For
                             Case "a" : Sresult = Sresult & "１"
                             Case "b" : Sresult = Sresult & "２"
                             Case "c" : Sresult = Sresult & "３"

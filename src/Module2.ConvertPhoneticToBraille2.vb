@@ -28,7 +28,6 @@ Partial Module Module2
         ' Some cases add 1 to i to use up the next character as well. In VB.NET this changes the
         ' For counter, so that character is skipped.
         For i = 2 To Len(SS) - 1
-            u = Mid(SS, i - 1, 1)
             u = Mid(SS, i, 1)
             kind = Mid(SS, i + 1, 1)
             ' uu is worked out again for every character, and is true only when P_前一字 is a digit.

@@ -3,8 +3,7 @@ Partial Module Module2
     Function ConvertPhoneticToBraille3(ByVal PH As String) As String
         'PH:注音符號
         Dim i As Integer
-        Dim tmPH, BR, Next_Pho, Prev_Pho As String
-        Prev_Pho = ""
+        Dim tmPH, BR, Next_Pho As String
         Next_Pho = ""
         BR = ""
         tmPH = ""
@@ -118,7 +117,7 @@ Partial Module Module2
                 Case "ˋ"
                     ' Chr(34) is the double quote, which cannot be written directly inside a
                     ' string literal.
-                    BR += CStr(Chr(34))
+                    BR += Chr(34)
                 Case "˙"
                     BR += "a"
                 Case "，"

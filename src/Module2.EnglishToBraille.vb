@@ -1,14 +1,9 @@
 Partial Module Module2
     Public Function ToBrailleCode(ByVal ST As String) As String
-        Dim CC1, CC As String
+        Dim CC1 As String
         Dim i As Integer
         Dim C_2 As Boolean
-        Dim SIGN_SYMBOL, NUM_SYMBOL As String
-        Const SIGN_SYMBOL_C = "jabcdefghi"  '後方特殊符號 
-        Const NUM_SYMBOL_C = "０１２３４５６７８９‧" '前方特殊符號 
         Const ORG_NUM_SYMBOL_C = "0123456789" '前方特殊符號 
-        SIGN_SYMBOL = SIGN_SYMBOL_C
-        NUM_SYMBOL = NUM_SYMBOL_C
         '------------------------------------------------------------------
         ST = " " & ST & " " '頭尾各加一空白
         C_2 = False
@@ -64,17 +59,13 @@ Partial Module Module2
         ' the error.
         On Error GoTo OUT_EDL
         Dim CC1, CC2, CC As String
-        Dim i, j As Integer
+        Dim i As Integer
         Dim P_A, K01 As Integer
         Dim C_11 As Boolean
-        Dim SIGN_SYMBOL, NUM_SYMBOL As String
         Const SIGN_SYMBOL_C = "jabcdefghi"  '後方特殊符號 
         Const NUM_SYMBOL_C = "０１２３４５６７８９" '前方特殊符號 
         Const ORG_NUM_SYMBOL_C = "0123456789" '前方特殊符號 
         '----------------------------------------------------------------------
-        SIGN_SYMBOL = SIGN_SYMBOL_C
-        NUM_SYMBOL = NUM_SYMBOL_C
-        '---------------------------------------------------------------		
         EnglishToBraille = ""
         ' Text wrapped in slashes is passed through unconverted between "33" marks, e.g. "/abc/"
         ' gives "33abc33"; "///" and "/pp/" are excluded and fall through to normal conversion.

@@ -205,10 +205,8 @@ Partial Module Module2
     Public Function Brl2SpeechMan(TXT As String, PH As Boolean) As String
         Dim ABC, EEE, FFF As String
         Dim s1 As String
-        Dim i, j, k, m As Integer
+        Dim i, j As Integer
         Dim point As Short = 0
-        m = 0
-        k = 0
         s1 = ""
         ABC = "opmqdfncklrkjeabighje"
         EEE = "><!5w0%(vuxz:*/|)0+5{st?.y937$}=_&8~46"
@@ -229,11 +227,9 @@ Partial Module Module2
                 ' After "#", letters a to j are read as digits 1 to 0 until the next space. "4"
                 ' directly after such a letter is read as a decimal point.
                 Case "#"
-                    k = 1
                     For j = i + 1 To Len(TXT)
                         Select Case Mid(TXT, j, 1)
                             Case " "
-                                k = 0
                                 s1 = s1 & " "
                                 Exit For
                             Case "a"
@@ -478,12 +474,10 @@ Partial Module Module2
     ''' entries match against.
     ''' </summary>
     Public Function ApplyPhoneticSubstitutions(Txt As String) As String
-        Dim leng, ii, en, pt As Integer
-        leng = ChineseToPhoneticMap.Length
+        Dim ii, en, pt As Integer
         ii = 1
         pt = 1
         Dim S1, S2 As String
-        Dim tmps As String = ""
 
         Txt = Txt.Replace("沼", "找")
         Txt = Txt.Replace("%", "％")
@@ -496,7 +490,6 @@ Partial Module Module2
                 S1 = Mid(ChineseToPhoneticMap, ii, en - ii)
                 S2 = Mid(ChineseToPhoneticMap, en + 1, pt - en - 1)
                 Txt = Txt.Replace(S1, S2)
-                tmps = tmps & S1 & " " & S2 & vbLf
             End If
             ii = pt + 1
             ' Stops at the first position where no further "\" or "|" is found.

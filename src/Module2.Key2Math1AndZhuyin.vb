@@ -5,7 +5,6 @@ Partial Module Module2
     ''' 32767 characters overflows.
     ''' </summary>
     Public Function Key2Math1(ST As String) As String
-        Dim SRC As String
         Dim STC As String = ""
         Dim CH As String
         Dim I As Integer
@@ -14,11 +13,9 @@ Partial Module Module2
         Dim SM2 As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZ"
         Key2Math1 = ""
 
-        SRC = ST
-
-        L = Len(SRC)
+        L = Len(ST)
         For I = 1 To L
-            CH = Mid(SRC, I, 1)
+            CH = Mid(ST, I, 1)
 
             Select Case CH
                 Case "1", "2", "3", "4", "5", "6", "7", "8", "9", "0"
@@ -26,7 +23,7 @@ Partial Module Module2
                     ' For example, "1=2" gives "#1 .k #2".
                     If I = 1 Or Right(STC, 1) = " " Then
                         STC = STC & "#" & CH
-                    ElseIf Mid(SRC, I - 1, 1) = ")" Then
+                    ElseIf Mid(ST, I - 1, 1) = ")" Then
                         STC = STC & ";" & CH
                     Else
                         STC = STC & CH
@@ -37,7 +34,7 @@ Partial Module Module2
                     STC = STC & "$%"
                 Case ">"
                     If I < L Then
-                        If Mid(SRC, I + 1, 1) = "<" Then
+                        If Mid(ST, I + 1, 1) = "<" Then
                             STC = STC & " $3o${3 "
                             ' Consumes the "<" of "><" so it is not converted again.
                             I = I + 1
@@ -111,21 +108,18 @@ Partial Module Module2
     ''' </summary>
     Function ZhuyinToBraille(ByRef PH As String) As String
         On Error GoTo err_
-        Dim C, A, B As Integer
+        Dim C, A As Integer
         Dim Z, R1 As String
         Dim PHA As String = "opmqdfncklrkjeabighje*/|><!5w0%(vuxz:"
         Dim PHB As String = "ㄅㄆㄇㄈㄉㄊㄋㄌㄍㄎㄏㄐㄑㄒㄓㄔㄕㄖㄗㄘㄙㄧㄨㄩㄚㄛㄜㄝㄞㄟㄠㄡㄢㄣㄤㄥㄦ"
         Dim PHC As String = "'1`""a"
-        Dim PHM As String = " ˊˇˋ˙" : Dim pm1 As String = "2 ; , ;--28800{ 33o - l o "
-        Dim PHP As String = "，；、「」『』（：）。！﹖"
+        Dim PHM As String = " ˊˇˋ˙"
         Dim Vowel11 As String = "ㄚㄛㄝㄞㄠㄡㄢㄣㄤㄥ"
-        Dim Vowel12 As String
         Dim Vowel13 As String = "ㄚㄛㄞㄟㄢㄣㄤㄥ"
         Dim Vowel14 As String = "ㄝㄢㄣㄥ"
         Dim Vowel21 As String = ")0+5{st?.y"
         Dim Vowel22 As String = "937$}=_&"
         Dim Vowel23 As String = "8~46"
-        Vowel12 = "ㄝㄢㄣㄥ"
         R1 = "" : ZhuyinToBraille = ""
 
         For C = 1 To Len(PH)
@@ -134,7 +128,7 @@ Partial Module Module2
             ' On the last character R1 is not refreshed, so it still holds that same character.
             If C < Len(PH) Then R1 = Mid(PH, C + 1, 1)
 
-            A = InStr(PHB, Z) : B = InStr(PHB, R1)
+            A = InStr(PHB, Z)
             ' PHB and PHA share positions: 1–21 are initials, 22–24 the medials ㄧㄨㄩ, and 25 onward
             ' the finals.
             If A > 0 And A < 22 Then
@@ -177,21 +171,18 @@ err_:
     ''' </summary>
     Function ZhuyinToBrailleUnspaced(ByRef PH As String) As String
         On Error GoTo err_
-        Dim C, A, B As Integer
+        Dim C, A As Integer
         Dim Z, R1 As String
         Dim PHA As String = "opmqdfncklrkjeabighje*/|><!5w0%(vuxz:"
         Dim PHB As String = "ㄅㄆㄇㄈㄉㄊㄋㄌㄍㄎㄏㄐㄑㄒㄓㄔㄕㄖㄗㄘㄙㄧㄨㄩㄚㄛㄜㄝㄞㄟㄠㄡㄢㄣㄤㄥㄦ"
         Dim PHC As String = "'1`""a"
-        Dim PHM As String = " ˊˇˋ˙" : Dim pm1 As String = "2 ; , ;--28800{ 33o - l o "
-        Dim PHP As String = "，；、「」『』（：）。！﹖"
+        Dim PHM As String = " ˊˇˋ˙"
         Dim Vowel11 As String = "ㄚㄛㄝㄞㄠㄡㄢㄣㄤㄥ"
-        Dim Vowel12 As String
         Dim Vowel13 As String = "ㄚㄛㄞㄟㄢㄣㄤㄥ"
         Dim Vowel14 As String = "ㄝㄢㄣㄥ"
         Dim Vowel21 As String = ")0+5{st?.y"
         Dim Vowel22 As String = "937$}=_&"
         Dim Vowel23 As String = "8~46"
-        Vowel12 = "ㄝㄢㄣㄥ"
         R1 = "" : ZhuyinToBrailleUnspaced = ""
 
         For C = 1 To Len(PH)
@@ -199,7 +190,7 @@ err_:
 
             If C < Len(PH) Then R1 = Mid(PH, C + 1, 1)
 
-            A = InStr(PHB, Z) : B = InStr(PHB, R1)
+            A = InStr(PHB, Z)
             If A > 0 And A < 22 Then
                 ZhuyinToBrailleUnspaced = ZhuyinToBrailleUnspaced & Mid(PHA, A, 1)
                 If InStr(PHM, R1) > 0 And A > 14 Then ZhuyinToBrailleUnspaced = ZhuyinToBrailleUnspaced & ":"

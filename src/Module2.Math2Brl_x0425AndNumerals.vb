@@ -256,12 +256,11 @@ L81:
     End Function
     Function ConvertFullWidthNumerals(ByVal ST As String) As String
         On Error GoTo -1
-        Dim STP, STP_alph, STP_nu, RT As String, J, P As Integer
+        Dim STP, STP_alph, STP_nu, RT As String, J As Integer
         RT = ""
         STP_alph = "---jabcdefghi44 #"
         STP_nu = "＿－／０１２３４５６７８９‧．　　"
         ST = " " & ST & " "
-        Dim flag As Boolean = False
         For J = 2 To Len(ST) - 1
             STP = Mid(ST, J, 1)
             ' Characters missing from STP_nu are dropped. The "#" is added only when the first
@@ -277,18 +276,15 @@ L81:
     End Function
     Function ConvertNumeralsToBraille(ByVal ST As String) As String
 
-        Dim STP, STP_alph, STP_nu, RT As String, J, P As Integer
+        Dim STP, STP_alph, RT As String, J, P As Integer
 
         STP_alph = "jabcdefghi"
-        STP_nu = "０１２３４５６７８９‧"
         Dim STP_nu2 As String = "0123456789"
         RT = ""
         P = InStr(ST, "--")
         ' Only the first "--" becomes "#", which the Select below then writes as " #".
         If P > 0 Then ST = Left(ST, P - 1) & "#" & Right(ST, Len(ST) - P - 1)
         ST = " " & ST & " "
-        Dim flag As Boolean = False
-        RT = ""
         For J = 2 To Len(ST) - 1
             STP = Mid(ST, J, 1)
             If STP >= "A" And STP <= "Z" Then

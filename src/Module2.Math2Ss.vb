@@ -38,7 +38,6 @@ TTT:
         k = InStr(st, "`") 'CHT '第一個`
         Dim s2 As String
         Do While k > 0
-            l = st.Length 'prog
             s1 = Mid(st, 1, k - 1) + "帶"
             ' Example: "`x2" becomes "帶x2素".
             For i = k + 1 To st.Length

@@ -5,8 +5,8 @@ Partial Module Module2
         On Error GoTo L651
         ' LargeValue chooses the output for "{" and "}" below.
         LargeValue = 1
-        Dim i, j, k, L, M, R1, o As Integer
-        Dim s, t, u, v, e As String
+        Dim i, j, k, L, o As Integer
+        Dim s, t, v As String
         Dim P1, P2, P3 As Boolean
         Math2brl = ""
         v = ""
@@ -50,14 +50,12 @@ Partial Module Module2
                 ' the padding and the spaces they add themselves.
                 If P_math空 Then st = st.Replace(" ", "") : st = st.Replace("　", "")
                 st = HL_case(st)
-                Dim 通, 轉, Lw, 前, 後 As String
+                Dim 轉, Lw, 前, 後 As String
                 ' Lw and 轉 are read in parallel by position, so both must keep the same length and
                 ' order.
                 Lw = "jabcdefghi."
                 轉 = "０１２３４５６７８９‧"
-                通 = "0123456789abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ"
-                L = 1 : k = 1 : M = 0 : R1 = 0
-                e = ""
+                L = 1 : k = 1
                 ' Padding with a space at each end means Mid(st, i - 1, 1) and Mid(st, i + 1, 1)
                 ' always find a neighbour. The loop from 2 to Len - 1 then covers exactly the
                 ' original characters. For "1+2" the padded text is " 1+2 ", j is 4 and i runs
@@ -79,7 +77,6 @@ Partial Module Module2
                     ' after "(" gets no "#".
                     If InStr("([{", t) > 0 Then P2 = True
                     If InStr(")]}", t) > 0 Then P2 = False
-                    M = 0 : R1 = 0
                     ' k starts at 1 and rises with each 根 or 指. 指 drops it again after its own
                     ' step, and 束 drops it for one 根, so k - 2 is the number of dots put before a
                     ' nested sign. With two open 根 signs, the second one sees k = 3 and gets one
@@ -649,7 +646,6 @@ Partial Module Module2
                             Case Else : Math2brl = Math2brl & t
                         End Select
                     End If
-                    u = t
                 Next
             End If
         End If
