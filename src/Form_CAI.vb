@@ -94,15 +94,15 @@ Public Class Form_CAI
             kn = 0 : ku = 0 : nn = 0
         End If
         If e.KeyCode = Keys.Enter Then
-            Dim ggs As String
-            ggs = Thebox.Text
+            Dim typed As String
+            typed = Thebox.Text
             ' Enter puts a line break into the box, so it is removed before comparing with the
             ' answer.
-            ggs = ggs.Replace(vbCr, "")
-            ggs = ggs.Replace(vbLf, "")
-            Thebox.Text = ggs
-            Thebox.SelectionStart = Len(ggs)
-            If ggs = RichTextBox2.Text And PL > 0 Then
+            typed = typed.Replace(vbCr, "")
+            typed = typed.Replace(vbLf, "")
+            Thebox.Text = typed
+            Thebox.SelectionStart = Len(typed)
+            If typed = RichTextBox2.Text And PL > 0 Then
                 Thebox.Text = ""
                 Ps = Ps + 1
                 If Ps > PL Then Ps = 1

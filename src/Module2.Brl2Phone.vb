@@ -1,11 +1,11 @@
 Partial Module Module2
     Public Function Brl2Phone(ByVal txt As String) As String
-        ' Any runtime error jumps to L189, so the caller gets whatever was converted before the
+        ' Any runtime error jumps to FINISH, so the caller gets whatever was converted before the
         ' error.
-        On Error GoTo L189
+        On Error GoTo FINISH
         Dim Sresult As String
         Dim i As Integer, only_one As Integer = 0, count As Integer
-        Dim tempChar As String, before_char As String, After_char As String
+        Dim tempChar As String, next_char As String, After_char As String
         Sresult = ""
         ' The bound is read once; branches that look ahead add to i so the characters they consume
         ' are not converted again. Empty input returns "".
@@ -81,8 +81,8 @@ Partial Module Module2
                         Sresult = Sresult & "﹑"
                     End If
                 Case ";"
-                    before_char = Mid(txt, i + 1, 1)
-                    Select Case before_char
+                    next_char = Mid(txt, i + 1, 1)
+                    Select Case next_char
                         Case "-" : Sresult = Sresult + "「" : i = i + 1
                         Case ";" : Sresult = Sresult + "私名" : i = i + 1
                         Case Else : Sresult = Sresult & "；"
@@ -237,7 +237,7 @@ Partial Module Module2
                 Case Else : Sresult = Sresult & Mid(txt, i, 1)
             End Select
         Next
-L189:
+FINISH:
         Brl2Phone = Sresult
     End Function
 End Module

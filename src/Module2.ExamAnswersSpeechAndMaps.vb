@@ -203,14 +203,14 @@ Partial Module Module2
     ''' names followed by a space. Otherwise it becomes Chinese punctuation marks.
     ''' </summary>
     Public Function Brl2SpeechMan(TXT As String, PH As Boolean) As String
-        Dim ABC, EEE, FFF As String
+        Dim initials, rhymes, tones As String
         Dim s1 As String
         Dim i, j As Integer
         Dim point As Short = 0
         s1 = ""
-        ABC = "opmqdfncklrkjeabighje"
-        EEE = "><!5w0%(vuxz:*/|)0+5{st?.y937$}=_&8~46"
-        FFF = "'1`""a"
+        initials = "opmqdfncklrkjeabighje"
+        rhymes = "><!5w0%(vuxz:*/|)0+5{st?.y937$}=_&8~46"
+        tones = "'1`""a"
 
 
         For i = 1 To Len(TXT)
@@ -440,12 +440,12 @@ Partial Module Module2
             ' InStr finds an empty string at position 1. "And" evaluates every operand, so Mid
             ' must tolerate out-of-range starts. A three-character syllable is tried first, then a
             ' two-character one.
-            If InStr(ABC, Mid(TXT, i, 1)) > 0 And InStr(EEE, Mid(TXT, i + 1, 1)) > 0 And InStr(FFF, Mid(TXT, i + 2, 1)) > 0 And i <= Len(TXT) - 2 Then
+            If InStr(initials, Mid(TXT, i, 1)) > 0 And InStr(rhymes, Mid(TXT, i + 1, 1)) > 0 And InStr(tones, Mid(TXT, i + 2, 1)) > 0 And i <= Len(TXT) - 2 Then
                 s1 = s1 & BrailleToPhonetic(Mid(TXT, i, 3))
                 i = i + 2
                 ok1 = True
             End If
-            If InStr(EEE, Mid(TXT, i, 1)) > 0 And InStr(FFF, Mid(TXT, i + 1, 1)) > 0 And i <= Len(TXT) - 1 Then
+            If InStr(rhymes, Mid(TXT, i, 1)) > 0 And InStr(tones, Mid(TXT, i + 1, 1)) > 0 And i <= Len(TXT) - 1 Then
                 s1 = s1 & BrailleToPhonetic(Mid(TXT, i, 2))
                 i = i + 1
                 ok2 = True

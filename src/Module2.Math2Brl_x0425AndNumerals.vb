@@ -1,7 +1,7 @@
 Partial Module Module2
     Function Math2Brl_x0425(ByVal ST As String) As String
-        ' Any runtime error jumps to L81 and returns whatever RT holds so far.
-        On Error GoTo L81
+        ' Any runtime error jumps to FINISH and returns whatever RT holds so far.
+        On Error GoTo FINISH
 
         Dim I, J, LL, U, K, P, N, pre1, A As Integer
         Dim flag_surd, flag_m3, flag_root, flag_bracket As Boolean
@@ -251,7 +251,7 @@ Partial Module Module2
         If flag_m3 Then RT = RT & "_#"
         If flag_surd Then RT = RT & "#"
 
-L81:
+FINISH:
         Return RT
     End Function
     Function ConvertFullWidthNumerals(ByVal ST As String) As String

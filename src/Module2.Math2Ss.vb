@@ -11,7 +11,7 @@ Partial Module Module2
         Dim i, j, k, l As Integer
         Dim s1, s As String
         st = st + " "
-TTT:
+RESCAN:
         ' "`??" must be handled before "??", since a "??" search would also match inside "`??".
         k = InStr(st, "`??") 'CHT '`??OR`[[]]
         If k > 0 Then
@@ -22,7 +22,7 @@ TTT:
             s = s.Replace("##", "素")
             s = s.Replace("_", "橫")
             st = Mid(st, 1, k - 1) + s + Mid(st, l + 2, st.Length - l - 1)
-            GoTo TTT
+            GoTo RESCAN
         End If
         k = InStr(st, "??") 'CHT '`??OR`[[]]
         If k > 0 Then
@@ -33,7 +33,7 @@ TTT:
             s = s.Replace("##", "母")
             s = s.Replace("_", "橫")
             st = Mid(st, 1, k - 1) + s + Mid(st, l + 2, st.Length - l - 1)
-            GoTo TTT
+            GoTo RESCAN
         End If
         k = InStr(st, "`") 'CHT '第一個`
         Dim s2 As String

@@ -1,8 +1,8 @@
 Partial Module Module2
     Public Function Math2brl(ByVal st As String) As String
-        ' Any runtime error jumps to L651. The text built up to the failing character still gets
+        ' Any runtime error jumps to FINISH. The text built up to the failing character still gets
         ' the closing replacements and is returned, instead of raising.
-        On Error GoTo L651
+        On Error GoTo FINISH
         ' LargeValue chooses the output for "{" and "}" below.
         LargeValue = 1
         Dim i, j, k, L, o As Integer
@@ -652,7 +652,7 @@ Partial Module Module2
 ' Every path reaches these replacements, including the "===" line, the "p." branch and an error
 ' exit. For the input "...", the first dot gives "#.", the second gives "." and the last (at i =
 ' j) gives "_4". The resulting "#.._4" collapses to "'''".
-L651:
+FINISH:
         Math2brl = Math2brl.Replace("#...", "'''")
         Math2brl = Math2brl.Replace("#..4", "'''")   '1105051053
         Math2brl = Math2brl.Replace("#.._4", "'''")   '1105051053

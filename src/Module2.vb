@@ -4,7 +4,7 @@ Partial Module Module2
 
     Public Function BrailleToPhonetic(ByVal txt As String) As String
         Dim middle As Integer, First As Integer, Last As Integer
-        Dim T111 As Integer = 0
+        Dim found As Integer = 0
         Last = Module1.P_bpMax
         First = 1
         Do
@@ -13,7 +13,7 @@ Partial Module Module2
             ' to match.
             If Len(txt) = 2 Then txt = txt & " "
             If Left(Module1.BraillePages(middle), 3) = txt Then
-                T111 = middle
+                found = middle
                 Exit Do
             ElseIf Left(Module1.BraillePages(middle), 3) > txt Then
                 Last = middle - 1
@@ -23,10 +23,10 @@ Partial Module Module2
         Loop Until First > Last
 
         ' The search starts at index 1, so zero means not found and a blank is returned.
-        If T111 = 0 Then
+        If found = 0 Then
             BrailleToPhonetic = " "
         Else
-            BrailleToPhonetic = Right(Module1.BraillePages(T111), Len(Module1.BraillePages(T111)) - 3)
+            BrailleToPhonetic = Right(Module1.BraillePages(found), Len(Module1.BraillePages(found)) - 3)
         End If
     End Function
 
