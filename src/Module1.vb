@@ -1244,12 +1244,10 @@ L0:
     Public Function P_ohterCH(ByVal TXT As String) As String
         Dim i, I1 As Integer
         Dim ST1, ST2 As String
-        Dim j As String
-        j = P_other
-        For i = 1 To Len(j)
-            I1 = InStr(i, j, vbLf)
-            ST1 = Mid(j, i, 1)
-            ST2 = Mid(j, i + 1, I1 - i - 1)
+        For i = 1 To Len(P_other)
+            I1 = InStr(i, P_other, vbLf)
+            ST1 = Mid(P_other, i, 1)
+            ST2 = Mid(P_other, i + 1, I1 - i - 1)
             TXT = TXT.Replace(ST1, ST2)
             i = I1
         Next

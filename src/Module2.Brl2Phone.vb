@@ -199,7 +199,7 @@ Partial Module Module2
                 Case "t" : Sresult = Sresult + "∣ㄢ"
                 Case "?" : Sresult = Sresult + "∣ㄣ"
                 ' ".k" is an equals sign. i skips the "k" and also the character after it.
-                Case "." : If Mid(txt, i + 1, 1) = "k" Then Sresult = Sresult + "＝ " : i = i + 1 + 1 Else Sresult = Sresult + "∣ㄤ"
+                Case "." : If Mid(txt, i + 1, 1) = "k" Then Sresult = Sresult + "＝ " : i = i + 2 Else Sresult = Sresult + "∣ㄤ"
                 Case "y" : If InStr("'1@`""", Mid(txt, i + 1, 1), CompareMethod.Binary) > 0 Then
                         Sresult = Sresult + "∣ㄥ"
                     Else : Sresult = Sresult + "〕"
